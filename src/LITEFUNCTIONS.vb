@@ -46,6 +46,11 @@ Public Module LiteFunctions
         Next
     End Sub
 
+    ''' <summary>Sets D to the date the file was last written.</summary>
+    Public Sub GetFileDates(ByVal FN As String, ByRef D As Date)
+        D = System.IO.File.GetLastWriteTime(FN)
+    End Sub
+
     Public Sub SetLstOnID(ByVal cbo As ListBox, ByVal id As Long)
         For I As Integer = 0 To cbo.Items.Count - 1
             If Support.GetItemData(cbo, I) = id Then

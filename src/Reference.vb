@@ -629,3 +629,15 @@ Public Class AuthHdr
     
     Public Password As String
 End Class
+
+'''<remarks/>
+Public Delegate Sub DPSretrieveCompletedEventHandler(ByVal sender As Object, ByVal e As DPSretrieveCompletedEventArgs)
+
+'''<remarks/>
+Public Delegate Sub DPSqueryCompletedEventHandler(ByVal sender As Object, ByVal e As DPSqueryCompletedEventArgs)
+
+'''<remarks/>
+Public Delegate Sub DPSdate2indexCompletedEventHandler(ByVal sender As Object, ByVal e As DPSdate2indexCompletedEventArgs)
+
+'''<remarks/>
+Public Delegate Sub DPSrequestTokenCompletedEventHandler(ByVal sender As Object, ByVal e As DPSrequestTokenCompletedEventArgs)
