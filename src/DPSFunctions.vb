@@ -577,7 +577,7 @@ Module DPSFunctions
                     For I As Integer = 0 To NodeL.Count - 1
                         Dim aDict As Dictionary(Of String, String) = GetDict(NodeL(I), NSM, "gen:Content/ch:Change/ch:ActionItem", "ch:DisplayName", "ch:Value")
                         Dim cDict As Dictionary(Of String, String) = GetDict(NodeL(I), NSM, "gen:Content/ch:Change/ch:InformationItem", "ch:DisplayName", "ch:Value")
-                        Dim iDict As Dictionary(Of String, String) = GetDict(NodeL(I), NSM, "gen:Content/inf:Information/inf::InformationItem", "inf:DisplayName", "inf:Value")
+                        Dim iDict As Dictionary(Of String, String) = GetDict(NodeL(I), NSM, "gen:Content/inf:Information/inf:InformationItem", "inf:DisplayName", "inf:Value")
                         Dim row As Integer = R0 + I
                         Dim S As String
                         Dim FN As String

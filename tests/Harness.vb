@@ -46,7 +46,7 @@ Public Class Work
     Public Shared Function Generic(ByVal Seq As Integer, ByVal EmpRef As String) As String
         Return $"<gen:GenericNotification xmlns:gen='urn:gen' xmlns:ch='urn:ch' xmlns:inf='urn:inf' FormType='GEN' IssueDate='2026-05-01' SequenceNumber='{Seq}'>" &
             $"<gen:EmployerRef>{EmpRef}</gen:EmployerRef><gen:EmployerName>Acme</gen:EmployerName><gen:MessageTypeID>41</gen:MessageTypeID>" &
-            "<gen:MessageTypeTitle>Late filing</gen:MessageTypeTitle><gen:MessageText>Filed late</gen:MessageText><gen:Content><ch:Change>" &
+            "<gen:MessageTypeTitle>Late filing</gen:MessageTypeTitle><gen:MessageText>Filed &quot;late&quot;</gen:MessageText><gen:Content><ch:Change>" &
             "<ch:InformationItem><ch:DisplayName>Forename</ch:DisplayName><ch:Value>Ann</ch:Value></ch:InformationItem>" &
             "<ch:InformationItem><ch:DisplayName>Surname</ch:DisplayName><ch:Value>Lee</ch:Value></ch:InformationItem>" &
             "<ch:InformationItem><ch:DisplayName>NINO</ch:DisplayName><ch:Value>AB123456C</ch:Value></ch:InformationItem>" &
