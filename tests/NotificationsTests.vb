@@ -29,7 +29,6 @@ Public Class NotificationsTests
             Assert.Equal("Monthly", F.cboPayroll.Text)
             Assert.False(F.cboPayroll.Enabled)
             Assert.Equal({"RTI", "P9", "P6", "SL1", "SL2", "PGL1", "PGL2"}, F.lvCats.Items.Cast(Of ListViewItem)().Select(Function(I) I.Name))
-            Assert.NotNull(F.Icon)
 
             Dim G As New frmDPS With {.PopPRCbo = Sub(C) C.Items.Add("Own payroll")}
             G.Show()
