@@ -165,7 +165,8 @@ Public Class NotificationsTests
                 Modal(Sub() F.ViewOldRTIBtn.PerformClick(),
                       Sub(Form)
                           Dim V As FolderViewer = CType(Form, FolderViewer)
-                          Dim Click = Sub(Col As Integer) V.lvFiles.GetType().GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(V.lvFiles, {New ColumnClickEventArgs(Col)})
+                          Dim Raise = Sub(Name As String, E As EventArgs) GetType(ListView).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {E.GetType()}, Nothing).Invoke(V.lvFiles, {E})
+                          Dim Click = Sub(Col As Integer) Raise("OnColumnClick", New ColumnClickEventArgs(Col))
                           Seen.Add({V.Text})
                           Click(1)
                           Seen.Add(Names(V))
@@ -173,6 +174,9 @@ Public Class NotificationsTests
                           Seen.Add(Names(V))
                           V.lvFiles.FocusedItem = V.lvFiles.Items(0)
                           V.OpenFileBtn.PerformClick()
+                          Dim At As Rectangle = V.lvFiles.Items(1).Bounds
+                          Raise("OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, At.X + 2, At.Y + 2, 0))
+                          Raise("OnDoubleClick", EventArgs.Empty)
                           V.TaxCodeUpd = Sub(Typ, FileName, PRID) Handed = Typ & "|" & FileName & "|" & PRID
                           V.OpenFileBtn.PerformClick()
                           V.CloseBtn.PerformClick()
@@ -184,6 +188,7 @@ Public Class NotificationsTests
             Assert.Equal({"b.xml 10/12/2025", "a.xml 02/01/2026"}, Seen(1))
             Assert.Equal({"a.xml 02/01/2026", "b.xml 10/12/2025"}, Seen(2))
             Assert.Equal(1, Viewers(Newer))
+            Assert.Equal(1, Viewers(Older))
             Assert.Equal("P9|" & Newer & "|2", Handed)
             Assert.False(Application.OpenForms.Cast(Of Form)().Any(Function(V) TypeOf V Is FolderViewer))
         End Using
