@@ -16,6 +16,7 @@ Public Class RTIDPS
     Private Const WrapperNS As String = "http://www.govtalk.gov.uk/taxation/DPSwrapper/1"
 
     Private ReadOnly m_USF As String
+    Private m_DPS As dps
 
     Public IsTest As Boolean
     Public Username As String
@@ -65,10 +66,13 @@ Public Class RTIDPS
         Return "<DPSretrieveResponse>" & SW.ToString() & "</DPSretrieveResponse>"
     End Function
 
+    ''' <summary>The dps client, made on first use.</summary>
     Private Function Client() As dps
-        Dim C As New dps(IsTest, m_USF)
-        C.Url = ServerUrl(C.Url)
-        Return C
+        If m_DPS Is Nothing Then
+            m_DPS = New dps(IsTest, m_USF)
+            m_DPS.Url = ServerUrl(m_DPS.Url)
+        End If
+        Return m_DPS
     End Function
 
     Private Function ServerUrl(ByVal Url As String) As String
