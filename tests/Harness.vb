@@ -122,13 +122,20 @@ Public Module UI
                                    End If
                                Next
                            End Sub
+        ' An exception in a window's handler, Answer's included, fails the test instead of
+        ' leaving Mono's exception window open.
+        Dim Thrown As Exception = Nothing
+        Dim Catcher As Threading.ThreadExceptionEventHandler = Sub(sender, e) Thrown = If(Thrown, e.Exception)
+        AddHandler Application.ThreadException, Catcher
         T.Start()
         Try
             Act()
         Finally
             T.Stop()
             T.Dispose()
+            RemoveHandler Application.ThreadException, Catcher
         End Try
+        If Thrown IsNot Nothing Then Throw New Exception("A window's handler failed", Thrown)
         Return Seen
     End Function
 
