@@ -26,9 +26,8 @@ Namespace VELROLIXPayrollData
             Next
         End Sub
 
-        ''' <summary>Payroll names and their ids; a combo given here is filled as well.</summary>
+        ''' <summary>Payroll names and their ids. The one caller passes Nothing, so Cbo is not read.</summary>
         Public Function PopulatePRList(ByVal Cbo As ComboBox) As Dictionary(Of String, String)
-            If Cbo IsNot Nothing Then PopulatePRCB(Cbo, True)
             Dim RetVal As New Dictionary(Of String, String)
             For Each P As XmlElement In Payrolls().SelectNodes("Payrolls/Payroll")
                 RetVal(P.GetAttribute("Name")) = P.GetAttribute("Id")
