@@ -68,7 +68,7 @@ Public Class ListViewColumnSorter
                 If DateComp = 0 Then
                     DateComp = ObjectCompare.Compare(X_End, Y_End)
                 End If
-                Return DateComp
+                compareResult = DateComp
             Else
                 compareResult = ObjectCompare.Compare(listviewX.SubItems(ColumnToSort).Text, listviewY.SubItems(ColumnToSort).Text)
             End If

@@ -30,8 +30,10 @@ Public Class RulesTests
         Assert.Equal(-1, Compare(S, "2026-1-9 - 2026-1-31", "2026-1-10 - 2026-1-11"))
         S.Order = SortOrder.Descending
         Assert.Equal(-1, Compare(S, "b", "A"))
+        Assert.Equal(-1, Compare(S, "2026-1-1 - 2026-1-31", "2026-1-1 - 2026-1-5"))
         S.Order = SortOrder.None
         Assert.Equal(0, Compare(S, "b", "A"))
+        Assert.Equal(0, Compare(S, "2026-1-1 - 2026-1-31", "2026-1-1 - 2026-1-5"))
     End Sub
 
     <Fact>
