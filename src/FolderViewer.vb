@@ -148,7 +148,7 @@ Friend Class FolderViewer
 	
 	Private Sub lvFiles_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lvFiles.DoubleClick
 		' DoubleClick carries no position, so the point saved in MouseDown picks the item.
-		OpenItem(lvFiles.GetItemAt(curX, curY))
+		If Not lvFiles.GetItemAt(curX, curY) Is Nothing Then OpenItem(lvFiles.GetItemAt(curX, curY))
 	End Sub
 	
 	Private Sub lvFiles_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles lvFiles.MouseDown

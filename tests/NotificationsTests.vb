@@ -177,6 +177,8 @@ Public Class NotificationsTests
                           Dim At As Rectangle = V.lvFiles.Items(1).Bounds
                           Raise("OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, At.X + 2, At.Y + 2, 0))
                           Raise("OnDoubleClick", EventArgs.Empty)
+                          Raise("OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, At.X + 2, At.Bottom + 40, 0))
+                          Raise("OnDoubleClick", EventArgs.Empty)
                           V.TaxCodeUpd = Sub(Typ, FileName, PRID) Handed = Typ & "|" & FileName & "|" & PRID
                           V.OpenFileBtn.PerformClick()
                           V.CloseBtn.PerformClick()
