@@ -439,7 +439,7 @@ Public Class frmDPSExp
     ''' </summary>
     Private Sub lvCats_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles lvCats.ItemSelectionChanged
         Dim I As Integer
-        If ItemProc Then Exit Sub
+        If ItemProc Or Not e.IsSelected Then Exit Sub
         ItemProc = True
         e.Item.Checked = Not e.Item.Checked
         If e.Item.Checked Then
@@ -517,9 +517,6 @@ Public Class frmDPSExp
 
             ' update HWMK 
             RTIDPS.PrevHWMK = CStr(hmk)
-            ' The high-water mark is stored after every batch, not once at the end. A failure
-            ' part-way through then leaves the batches already saved marked as fetched.
-            DataCon.HighWaterMark(NT, prID) = hmk
 
             CRC = CRC + RFC
             FileCRC = FileCRC + RFC
@@ -533,6 +530,9 @@ Public Class frmDPSExp
             If chkOFPP.Checked = True Then
                 If FileCRC >= MRPF Then
                     Call SaveFile((XObj), (FT), FileToUSe, FNm, (TR), (NT), NoL)
+                    ' The high-water mark is stored only once the batches it covers are saved, so
+                    ' a failure part-way through leaves the unsaved ones to be fetched again.
+                    DataCon.HighWaterMark(NT, prID) = hmk
                     XObj = Nothing : FileToUSe = "" : FileCRC = 0
                 End If
             End If
@@ -548,6 +548,7 @@ Public Class frmDPSExp
         If FileCRC > 0 Then
             Call SaveFile((XObj), (FT), FileToUSe, FNm, (TR), (NT), NoL)
         End If
+        DataCon.HighWaterMark(NT, prID) = hmk
 
         NoM = RID
 
@@ -759,6 +760,7 @@ Err_:
         lblProg.Refresh()
         Prog.Visible = True
         Prog.Refresh()
+        ExportBtn.Enabled = False
 
         Try
             ' FileToUse lives outside the payroll loop, so in combined mode every payroll appends
@@ -815,6 +817,7 @@ Err_:
         lblProg.Text = ""
         lblProg.Visible = False
         Prog.Visible = False
+        ExportBtn.Enabled = True
 
     End Sub
 

@@ -113,6 +113,8 @@ Public Class ExportTests
             F.optCSV.Checked = True
             F.DefPath = ""
             Assert.Equal({"Please select a location to save the export file to."}, Modal(Sub() F.ExportBtn.PerformClick()))
+            F.DefPath = Path.Combine(W.Folder, "Gone")
+            Assert.Single(Modal(Sub() F.ExportBtn.PerformClick()))
             Assert.Empty(Exports(W))
             Assert.Equal(0L, W.HWM("P9", 1))
         End Using
