@@ -609,7 +609,7 @@ Module DPSFunctions
                         RetVal.Rows(row).Cells(15) = GetText(NodeL(I), NSM, "gen:MessageText", "S", DF)
                         RetVal.Rows(row).Cells(16) = CStr(GetText(iDict, "Period Ending", "D", DF))
                         RetVal.Rows(row).Cells(17) = GetText(NodeL(I), NSM, "gen:EmployerName", "S", DF)
-                        RetVal.Rows(I).Cells(18) = ""
+                        RetVal.Rows(row).Cells(18) = ""
                     Next I
                 End If
             Case "P9"

@@ -242,7 +242,7 @@ L0:
     ''' box. ItemProc also keeps the ItemCheck handler out of the way while this runs.
     ''' </summary>
     Private Sub lvCats_ItemSelectionChanged(sender As Object, e As ListViewItemSelectionChangedEventArgs) Handles lvCats.ItemSelectionChanged
-        If Not ItemProc Then
+        If Not ItemProc And e.IsSelected Then
             ItemProc = True
             e.Item.Checked = Not e.Item.Checked
             If (e.Item).Checked Then
@@ -318,6 +318,7 @@ L0:
         End If
 
         Cursor = System.Windows.Forms.Cursors.WaitCursor
+        OkBtn.Enabled = False
 
         'determine what is selected
         noticeType = NotType
@@ -327,6 +328,7 @@ L0:
         UpdFileName = Process()
 
         Cursor = System.Windows.Forms.Cursors.Default
+        OkBtn.Enabled = True
 
         'here we will set an option to display tax code notes to be updated
         If TaxCodeUpd IsNot Nothing And UpdFileName <> "" Then
