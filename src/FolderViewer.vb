@@ -148,7 +148,8 @@ Friend Class FolderViewer
 	
 	Private Sub lvFiles_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lvFiles.DoubleClick
 		' DoubleClick carries no position, so the point saved in MouseDown picks the item.
-		If Not lvFiles.GetItemAt(curX, curY) Is Nothing Then OpenItem(lvFiles.GetItemAt(curX, curY))
+		Dim itm As System.Windows.Forms.ListViewItem = lvFiles.GetItemAt(curX, curY)
+		If Not itm Is Nothing Then OpenItem(itm)
 	End Sub
 	
 	Private Sub lvFiles_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles lvFiles.MouseDown
