@@ -468,9 +468,9 @@ Public Class frmDPSExp
     ''' name written, or an empty result when no token is obtained, nothing is pending, nothing is
     ''' saved, or an error occurs. The caller counts the payroll only when the result is non-empty.
     ''' </summary>
-    Private Function Process(ByVal prID As Integer, ByVal NT As String, ByRef NoM As Long, ByVal FT As String, ByRef FileToUSe As String, ByRef NoL As Long) As String
+    Private Function Process(ByVal prID As Integer, ByVal NT As String, ByRef NoM As Long, ByVal FT As String, ByRef FileToUse As String, ByRef NoL As Long) As String
         Dim TR As String
-        Dim PayTo, Petn, HWMK As String
+        Dim UNAME, PSW, PN As String
         Dim XStr As String
         Dim FNm As String
         Dim more As Boolean
@@ -482,15 +482,15 @@ Public Class frmDPSExp
         On Error GoTo Err_
 
         NoM = 0
-        TR = "" : PayTo = "" : Petn = "" : HWMK = "" : hmk = 0
+        TR = "" : UNAME = "" : PSW = "" : PN = "" : hmk = 0
 
         RID = NumOfRec
-        Call LoadPRDataForDPS(prID, PayTo, Petn, TR, hmk, NT)
+        Call LoadPRDataForDPS(prID, UNAME, PSW, TR, hmk, NT)
 
         RTIDPS = New RTIDPS(SettingsFile)
         RTIDPS.IsTest = LiteFunctions.SToB(SERVSTAT)
-        RTIDPS.Username = PayTo
-        RTIDPS.Password = Petn
+        RTIDPS.Username = UNAME
+        RTIDPS.Password = PSW
         RTIDPS.EmpRef = ProcTR((TR))
         RTIDPS.VendorID = VENDORID
         RTIDPS.PrevHWMK = CStr(hmk)
@@ -512,7 +512,7 @@ Public Class frmDPSExp
         Do
             RFC = 0
             XStr = RTIDPS.Retrieve(NT, CStr(RID))
-            Call DPSFunctions.ProcessDPS(XStr, more, hmk, HWMK, NT, RFC)
+            Call DPSFunctions.ProcessDPS(XStr, more, hmk, PN, NT, RFC)
             DPSFunctions.AppendToXMLObj(XObj, (XStr), "")
 
             ' update HWMK 
@@ -529,11 +529,11 @@ Public Class frmDPSExp
             ' reaches MRPF. Clearing FileToUse and XObj makes the next save start a fresh file.
             If chkOFPP.Checked = True Then
                 If FileCRC >= MRPF Then
-                    Call SaveFile((XObj), (FT), FileToUSe, FNm, (TR), (NT), NoL)
+                    Call SaveFile((XObj), (FT), FileToUse, FNm, (TR), (NT), NoL)
                     ' The high-water mark is stored only once the batches it covers are saved, so
                     ' a failure part-way through leaves the unsaved ones to be fetched again.
                     DataCon.HighWaterMark(NT, prID) = hmk
-                    XObj = Nothing : FileToUSe = "" : FileCRC = 0
+                    XObj = Nothing : FileToUse = "" : FileCRC = 0
                 End If
             End If
 
@@ -546,7 +546,7 @@ Public Class frmDPSExp
         ' Saves the remainder after the loop. When every batch was already saved, or nothing came
         ' back, FileCRC is 0 and FNm stays empty.
         If FileCRC > 0 Then
-            Call SaveFile((XObj), (FT), FileToUSe, FNm, (TR), (NT), NoL)
+            Call SaveFile((XObj), (FT), FileToUse, FNm, (TR), (NT), NoL)
         End If
         DataCon.HighWaterMark(NT, prID) = hmk
 
@@ -558,7 +558,7 @@ Public Class frmDPSExp
 Err_:
         ' On any error, a header-only record with Error=1 and the error text is written to the
         ' same target file. The failure then shows in the export, and the payroll is not counted.
-        Call SaveErr(prID, NT, NoM, (FT), FileToUSe, NoL, FNm, (TR))
+        Call SaveErr(prID, NT, NoM, (FT), FileToUse, NoL, FNm, (TR))
         Process = Nothing
         '------------------------------------------------------------------------------------
     End Function
@@ -606,7 +606,7 @@ Err_:
     ''' Chooses the file in the same way as SaveFile. For CSV and XLS the final argument is True
     ''' here and False in SaveFile.
     ''' </summary>
-    Private Sub SaveErr(ByVal prID As Integer, ByVal NT As String, ByRef NoM As Long, ByVal FT As String, ByRef FileToUSe As String, ByRef NoL As Long, ByRef File As String, ByVal tr As String)
+    Private Sub SaveErr(ByVal prID As Integer, ByVal NT As String, ByRef NoM As Long, ByVal FT As String, ByRef FileToUse As String, ByRef NoL As Long, ByRef File As String, ByVal tr As String)
         Dim XStr As XmlElement
         Dim xObj As XmlDocument
         Dim NS As String
@@ -633,31 +633,31 @@ Err_:
 
         Select Case UCase(FT)
             Case "XML"
-                If chkOFPP.Checked = True OrElse FileToUSe = "" Then
+                If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     sNoM = ""
                     If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
                     File = DPSFunctions.SaveXMLFileA((xObj), (NT), (sNoM), (Folder.Text), Not (chkOFPP.Checked))
-                    FileToUSe = File
+                    FileToUse = File
                 Else
-                    File = DPSFunctions.SaveXMLFileA((xObj), (FileToUSe), True)
+                    File = DPSFunctions.SaveXMLFileA((xObj), (FileToUse), True)
                 End If
             Case "CSV"
-                If chkOFPP.Checked = True OrElse FileToUSe = "" Then
+                If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     sNoM = ""
                     If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
                     File = DPSFunctions.SaveCSVFileA((xObj), (NT), (sNoM), (Folder.Text), NoL, True)
-                    FileToUSe = File
+                    FileToUse = File
                 Else
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (FileToUSe), NoL, True)
+                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (FileToUse), NoL, True)
                 End If
             Case "XLS"
-                If chkOFPP.Checked = True OrElse FileToUSe = "" Then
+                If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     sNoM = ""
                     If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
                     File = DPSFunctions.SaveXLSFileA((xObj), (NT), (sNoM), (Folder.Text), NoL, True)
-                    FileToUSe = File
+                    FileToUse = File
                 Else
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (FileToUSe), NoL, True)
+                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (FileToUse), NoL, True)
                 End If
         End Select
     End Sub
