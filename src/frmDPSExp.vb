@@ -569,31 +569,31 @@ Err_:
     ''' </summary>
     Private Sub SaveFile(ByVal xObj As XmlDocument, ByVal FT As String, ByRef FileToUse As String, ByRef File As String, ByVal tr As String, ByVal NT As String, ByRef NoL As Long)
 
-        Dim sNoM As String
+        Dim Ref As String
         Select Case UCase(FT)
             Case "XML"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
-                    sNoM = ""
-                    If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXMLFileA((xObj), (NT), (sNoM), (Folder.Text), Not (chkOFPP.Checked))
+                    Ref = ""
+                    If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
+                    File = DPSFunctions.SaveXMLFileA((xObj), (NT), (Ref), (Folder.Text), Not (chkOFPP.Checked))
                     FileToUse = File
                 Else
                     File = DPSFunctions.SaveXMLFileA((xObj), (FileToUse), True)
                 End If
             Case "CSV"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
-                    sNoM = ""
-                    If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (sNoM), (Folder.Text), NoL, False)
+                    Ref = ""
+                    If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
+                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (Ref), (Folder.Text), NoL, False)
                     FileToUse = File
                 Else
                     File = DPSFunctions.SaveCSVFileA((xObj), (NT), (FileToUse), NoL, False)
                 End If
             Case "XLS"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
-                    sNoM = ""
-                    If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (sNoM), (Folder.Text), NoL, False)
+                    Ref = ""
+                    If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
+                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (Ref), (Folder.Text), NoL, False)
                     FileToUse = File
                 Else
                     File = DPSFunctions.SaveXLSFileA((xObj), (NT), (FileToUse), NoL, False)
@@ -607,7 +607,7 @@ Err_:
     ''' here and False in SaveFile.
     ''' </summary>
     Private Sub SaveErr(ByVal prID As Integer, ByVal NT As String, ByRef NoM As Long, ByVal FT As String, ByRef FileToUse As String, ByRef NoL As Long, ByRef File As String, ByVal tr As String)
-        Dim XStr As XmlElement
+        Dim Root As XmlElement
         Dim xObj As XmlDocument
         Dim NS As String
         Dim Hd As XmlElement
@@ -617,10 +617,10 @@ Err_:
 
         NS = "http://www.govtalk.gov.uk/taxation/DPSwrapper/1"
 
-        XStr = xObj.CreateElement("DPSdata", NS)
+        Root = xObj.CreateElement("DPSdata", NS)
         Hd = xObj.CreateElement("DPSheader", NS)
-        XStr.AppendChild(Hd)
-        xObj.AppendChild(XStr)
+        Root.AppendChild(Hd)
+        xObj.AppendChild(Root)
 
         Call SetText(Hd, "Service", "PAYE", NS)
         Call SetText(Hd, "EntityType", "EmpRef", NS)
@@ -629,32 +629,32 @@ Err_:
         Call SetText(Hd, "Error", "1", NS)
         Call SetText(Hd, "ErrorMessage", Err.Description, NS)
 
-        Dim sNoM As String
+        Dim Ref As String
 
         Select Case UCase(FT)
             Case "XML"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
-                    sNoM = ""
-                    If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXMLFileA((xObj), (NT), (sNoM), (Folder.Text), Not (chkOFPP.Checked))
+                    Ref = ""
+                    If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
+                    File = DPSFunctions.SaveXMLFileA((xObj), (NT), (Ref), (Folder.Text), Not (chkOFPP.Checked))
                     FileToUse = File
                 Else
                     File = DPSFunctions.SaveXMLFileA((xObj), (FileToUse), True)
                 End If
             Case "CSV"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
-                    sNoM = ""
-                    If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (sNoM), (Folder.Text), NoL, True)
+                    Ref = ""
+                    If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
+                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (Ref), (Folder.Text), NoL, True)
                     FileToUse = File
                 Else
                     File = DPSFunctions.SaveCSVFileA((xObj), (NT), (FileToUse), NoL, True)
                 End If
             Case "XLS"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
-                    sNoM = ""
-                    If chkOFPP.Checked = True Then sNoM = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (sNoM), (Folder.Text), NoL, True)
+                    Ref = ""
+                    If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
+                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (Ref), (Folder.Text), NoL, True)
                     FileToUse = File
                 Else
                     File = DPSFunctions.SaveXLSFileA((xObj), (NT), (FileToUse), NoL, True)
@@ -689,17 +689,17 @@ Err_:
     ''' per chunk gives 3, and 0 records gives 0. An RPC of 0 throws on the integer division.
     ''' </summary>
     Private Sub SpecialInitPB(ByRef NoRec As Integer, ByRef RPC As Integer)
-        Dim [Rem] As Integer
+        Dim MaxValue As Integer
 
-        [Rem] = NoRec \ RPC
+        MaxValue = NoRec \ RPC
         If NoRec > 0 Then
             If NoRec Mod RPC > 0 Then
-                [Rem] = [Rem] + 1
+                MaxValue = MaxValue + 1
             End If
         End If
 
         Prog.Minimum = 0
-        Prog.Maximum = [Rem]
+        Prog.Maximum = MaxValue
         Prog.Value = 0
 
     End Sub
