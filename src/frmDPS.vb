@@ -245,7 +245,7 @@ L0:
         If Not ItemProc And e.IsSelected Then
             ItemProc = True
             e.Item.Checked = Not e.Item.Checked
-            If (e.Item).Checked Then
+            If e.Item.Checked Then
                 Dim I As Integer
                 For I = 0 To lvCats.Items.Count - 1
                     If lvCats.Items(I).Name <> e.Item.Name Then
@@ -262,7 +262,7 @@ L0:
         If Not ItemProc Then
             ItemProc = True
             Item.Checked = Not Item.Checked
-            If (Item).Checked Then
+            If Item.Checked Then
                 Dim I As Integer
                 For I = 0 To lvCats.Items.Count - 1
                     If lvCats.Items(I).Name <> Item.Name Then

@@ -491,7 +491,7 @@ Public Class frmDPSExp
         RTIDPS.IsTest = LiteFunctions.SToB(SERVSTAT)
         RTIDPS.Username = UNAME
         RTIDPS.Password = PSW
-        RTIDPS.EmpRef = ProcTR((TR))
+        RTIDPS.EmpRef = ProcTR(TR)
         RTIDPS.VendorID = VENDORID
         RTIDPS.PrevHWMK = CStr(hmk)
         RTIDPS.Init_RequestToken(True)
@@ -513,7 +513,7 @@ Public Class frmDPSExp
             RFC = 0
             XStr = RTIDPS.Retrieve(NT, CStr(RID))
             Call DPSFunctions.ProcessDPS(XStr, more, hmk, PN, NT, RFC)
-            DPSFunctions.AppendToXMLObj(XObj, (XStr), "")
+            DPSFunctions.AppendToXMLObj(XObj, XStr, "")
 
             ' update HWMK 
             RTIDPS.PrevHWMK = CStr(hmk)
@@ -529,7 +529,7 @@ Public Class frmDPSExp
             ' reaches MRPF. Clearing FileToUse and XObj makes the next save start a fresh file.
             If chkOFPP.Checked = True Then
                 If FileCRC >= MRPF Then
-                    Call SaveFile((XObj), (FT), FileToUse, FNm, (TR), (NT), NoL)
+                    Call SaveFile(XObj, FT, FileToUse, FNm, TR, NT, NoL)
                     ' The high-water mark is stored only once the batches it covers are saved, so
                     ' a failure part-way through leaves the unsaved ones to be fetched again.
                     DataCon.HighWaterMark(NT, prID) = hmk
@@ -546,7 +546,7 @@ Public Class frmDPSExp
         ' Saves the remainder after the loop. When every batch was already saved, or nothing came
         ' back, FileCRC is 0 and FNm stays empty.
         If FileCRC > 0 Then
-            Call SaveFile((XObj), (FT), FileToUse, FNm, (TR), (NT), NoL)
+            Call SaveFile(XObj, FT, FileToUse, FNm, TR, NT, NoL)
         End If
         DataCon.HighWaterMark(NT, prID) = hmk
 
@@ -558,7 +558,7 @@ Public Class frmDPSExp
 Err_:
         ' On any error, a header-only record with Error=1 and the error text is written to the
         ' same target file. The failure then shows in the export, and the payroll is not counted.
-        Call SaveErr(prID, NT, NoM, (FT), FileToUse, NoL, FNm, (TR))
+        Call SaveErr(prID, NT, NoM, FT, FileToUse, NoL, FNm, TR)
         Process = Nothing
         '------------------------------------------------------------------------------------
     End Function
@@ -575,28 +575,28 @@ Err_:
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     Ref = ""
                     If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXMLFileA((xObj), (NT), (Ref), (Folder.Text), Not (chkOFPP.Checked))
+                    File = DPSFunctions.SaveXMLFileA(xObj, NT, Ref, Folder.Text, Not chkOFPP.Checked)
                     FileToUse = File
                 Else
-                    File = DPSFunctions.SaveXMLFileA((xObj), (FileToUse), True)
+                    File = DPSFunctions.SaveXMLFileA(xObj, FileToUse, True)
                 End If
             Case "CSV"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     Ref = ""
                     If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (Ref), (Folder.Text), NoL, False)
+                    File = DPSFunctions.SaveCSVFileA(xObj, NT, Ref, Folder.Text, NoL, False)
                     FileToUse = File
                 Else
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (FileToUse), NoL, False)
+                    File = DPSFunctions.SaveCSVFileA(xObj, NT, FileToUse, NoL, False)
                 End If
             Case "XLS"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     Ref = ""
                     If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (Ref), (Folder.Text), NoL, False)
+                    File = DPSFunctions.SaveXLSFileA(xObj, NT, Ref, Folder.Text, NoL, False)
                     FileToUse = File
                 Else
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (FileToUse), NoL, False)
+                    File = DPSFunctions.SaveXLSFileA(xObj, NT, FileToUse, NoL, False)
                 End If
         End Select
 
@@ -624,8 +624,8 @@ Err_:
 
         Call SetText(Hd, "Service", "PAYE", NS)
         Call SetText(Hd, "EntityType", "EmpRef", NS)
-        Call SetText(Hd, "Entity", (tr), NS)
-        Call SetText(Hd, "DataType", (NT), NS)
+        Call SetText(Hd, "Entity", tr, NS)
+        Call SetText(Hd, "DataType", NT, NS)
         Call SetText(Hd, "Error", "1", NS)
         Call SetText(Hd, "ErrorMessage", Err.Description, NS)
 
@@ -636,28 +636,28 @@ Err_:
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     Ref = ""
                     If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXMLFileA((xObj), (NT), (Ref), (Folder.Text), Not (chkOFPP.Checked))
+                    File = DPSFunctions.SaveXMLFileA(xObj, NT, Ref, Folder.Text, Not chkOFPP.Checked)
                     FileToUse = File
                 Else
-                    File = DPSFunctions.SaveXMLFileA((xObj), (FileToUse), True)
+                    File = DPSFunctions.SaveXMLFileA(xObj, FileToUse, True)
                 End If
             Case "CSV"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     Ref = ""
                     If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (Ref), (Folder.Text), NoL, True)
+                    File = DPSFunctions.SaveCSVFileA(xObj, NT, Ref, Folder.Text, NoL, True)
                     FileToUse = File
                 Else
-                    File = DPSFunctions.SaveCSVFileA((xObj), (NT), (FileToUse), NoL, True)
+                    File = DPSFunctions.SaveCSVFileA(xObj, NT, FileToUse, NoL, True)
                 End If
             Case "XLS"
                 If chkOFPP.Checked = True OrElse FileToUse = "" Then
                     Ref = ""
                     If chkOFPP.Checked = True Then Ref = tr.Replace("/", "")
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (Ref), (Folder.Text), NoL, True)
+                    File = DPSFunctions.SaveXLSFileA(xObj, NT, Ref, Folder.Text, NoL, True)
                     FileToUse = File
                 Else
-                    File = DPSFunctions.SaveXLSFileA((xObj), (NT), (FileToUse), NoL, True)
+                    File = DPSFunctions.SaveXLSFileA(xObj, NT, FileToUse, NoL, True)
                 End If
         End Select
     End Sub
@@ -738,7 +738,7 @@ Err_:
 
         ' The checks run in this order: category, then format, then folder. Each one stops before
         ' any progress UI is shown.
-        If (lvCats.CheckedItems.Count) <> 1 Then
+        If lvCats.CheckedItems.Count <> 1 Then
             MsgBox("Please select a notification category.", vbExclamation, "   Invalid Value")
             Exit Sub
         End If
