@@ -592,22 +592,22 @@ Module DPSFunctions
                         ' The second forename from the action items is joined with a single space
                         ' only when both parts are present. "Ann" and "Marie" give "Ann Marie",
                         ' and a blank forename gives just "Marie".
-                        FN = CStr(GetText(cDict, "Forename", "S", DF))
+                        FN = GetText(cDict, "Forename", "S", DF)
                         SN = GetText(aDict, "Second Forename", "S", DF)
                         If FN <> "" And SN <> "" Then FN &= " "
                         FN &= SN
                         RetVal.Rows(row).Cells(5) = FN
                         RetVal.Rows(row).Cells(6) = ""
-                        RetVal.Rows(row).Cells(7) = CStr(GetText(cDict, "Surname", "S", DF))
-                        RetVal.Rows(row).Cells(8) = CStr(GetText(aDict, "Date of Birth", "D", DF))
-                        RetVal.Rows(row).Cells(9) = CStr(GetText(cDict, "NINO", "S", DF))
+                        RetVal.Rows(row).Cells(7) = GetText(cDict, "Surname", "S", DF)
+                        RetVal.Rows(row).Cells(8) = GetText(aDict, "Date of Birth", "D", DF)
+                        RetVal.Rows(row).Cells(9) = GetText(cDict, "NINO", "S", DF)
                         RetVal.Rows(row).Cells(10) = ""
                         RetVal.Rows(row).Cells(11) = ""
                         RetVal.Rows(row).Cells(12) = ""
                         RetVal.Rows(row).Cells(13) = GetText(NodeL(I), NSM, "gen:MessageTypeID", "S", DF)
                         RetVal.Rows(row).Cells(14) = GetText(NodeL(I), NSM, "gen:MessageTypeTitle", "S", DF)
                         RetVal.Rows(row).Cells(15) = GetText(NodeL(I), NSM, "gen:MessageText", "S", DF)
-                        RetVal.Rows(row).Cells(16) = CStr(GetText(iDict, "Period Ending", "D", DF))
+                        RetVal.Rows(row).Cells(16) = GetText(iDict, "Period Ending", "D", DF)
                         RetVal.Rows(row).Cells(17) = GetText(NodeL(I), NSM, "gen:EmployerName", "S", DF)
                         RetVal.Rows(row).Cells(18) = ""
                     Next I

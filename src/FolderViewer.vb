@@ -153,8 +153,6 @@ Friend Class FolderViewer
 	End Sub
 	
 	Private Sub lvFiles_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles lvFiles.MouseDown
-		Dim Button As Short = eventArgs.Button \ &H100000
-		Dim Shift As Short = System.Windows.Forms.Control.ModifierKeys \ &H10000
 		curX = eventArgs.X
 		curY = eventArgs.Y
 	End Sub
