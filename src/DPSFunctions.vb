@@ -117,8 +117,6 @@ Module DPSFunctions
             Dim DN As XmlNode = GetNode(DObj, hPath, DM)
             Dim S As Long
             Dim D As Long
-            Dim W As Long
-            Dim WW As Long
 
             ' Header fields merge differently: Got keeps the smaller value, NItems and
             ' NItemsReturned are summed, and HighWaterMark keeps the larger. A destination with
@@ -579,7 +577,6 @@ Module DPSFunctions
                         Dim cDict As Dictionary(Of String, String) = GetDict(NodeL(I), NSM, "gen:Content/ch:Change/ch:InformationItem", "ch:DisplayName", "ch:Value")
                         Dim iDict As Dictionary(Of String, String) = GetDict(NodeL(I), NSM, "gen:Content/inf:Information/inf:InformationItem", "inf:DisplayName", "inf:Value")
                         Dim row As Integer = R0 + I
-                        Dim S As String
                         Dim FN As String
                         Dim SN As String
 
